@@ -1,0 +1,1 @@
+Marker: this page is precompiled into bin/App.dll.
