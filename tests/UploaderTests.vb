@@ -34,9 +34,9 @@ Namespace EnsinoBasico.Tests
         End Sub
 
         ''' <summary>
-        ''' Posts the page back as the browser does, with the files chosen and, when confirming, Confirmar.
+        ''' Confirms the page as the browser does, with the files chosen.
         ''' </summary>
-        Public Function Post(ByVal files As Dictionary(Of String, Byte()), ByVal confirm As Boolean) As HttpResponseMessage
+        Public Function Post(ByVal files As Dictionary(Of String, Byte())) As HttpResponseMessage
             Dim page As String = Client.GetStringAsync(Url).Result
             Dim form As New MultipartFormDataContent()
             For Each field As Match In Regex.Matches(page, "<input type=""hidden"" name=""(\w+)"" id=""\w+"" value=""([^""]*)""")
@@ -48,7 +48,7 @@ Namespace EnsinoBasico.Tests
                 part.Headers.ContentDisposition = New ContentDispositionHeaderValue("form-data") With {.Name = """AsyncUpload1""", .FileName = """" & file.Key & """"}
                 form.Add(part)
             Next
-            If confirm Then form.Add(New StringContent("Confirmar"), "RadButton1")
+            form.Add(New StringContent("Confirmar"), "RadButton1")
             Return Client.PostAsync(Url, form).Result
         End Function
 
@@ -88,7 +88,7 @@ Namespace EnsinoBasico.Tests
             Dim files As New Dictionary(Of String, Byte()) From {
                 {Guid.NewGuid().ToString() & ".txt", Text.Encoding.UTF8.GetBytes("Sumário da aula 1")},
                 {Guid.NewGuid().ToString() & ".jpg", photo}}
-            Dim response As HttpResponseMessage = site.Post(files, True)
+            Dim response As HttpResponseMessage = site.Post(files)
             Assert.Equal(200, CInt(response.StatusCode))
             For Each file As KeyValuePair(Of String, Byte()) In files
                 Dim saved As String = Path.Combine(uploads, file.Key)
@@ -100,7 +100,7 @@ Namespace EnsinoBasico.Tests
         <Fact>
         Public Sub ConfirmWithoutFilesSavesNothing()
             Dim before As Integer = If(Directory.Exists(uploads), Directory.GetFiles(uploads).Length, 0)
-            Dim response As HttpResponseMessage = site.Post(New Dictionary(Of String, Byte()) From {{"", New Byte() {}}}, True)
+            Dim response As HttpResponseMessage = site.Post(New Dictionary(Of String, Byte()) From {{"", New Byte() {}}})
             Assert.Equal(200, CInt(response.StatusCode))
             Assert.Contains("id=""DemoContainer1""", response.Content.ReadAsStringAsync().Result)
             Assert.Equal(before, If(Directory.Exists(uploads), Directory.GetFiles(uploads).Length, 0))
