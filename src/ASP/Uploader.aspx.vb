@@ -57,7 +57,7 @@ Namespace ASP
             Dim serviceProvider As IServiceProvider = HttpRuntime.WebObjectActivator
             Dim title As HtmlTitle
             If serviceProvider IsNot Nothing Then
-                title = CType(HttpRuntime.WebObjectActivator.GetService(GetType(HtmlTitle)), HtmlTitle)
+                title = CType(serviceProvider.GetService(GetType(HtmlTitle)), HtmlTitle)
             Else
                 title = New HtmlTitle()
             End If
@@ -82,7 +82,7 @@ Namespace ASP
             Dim serviceProvider As IServiceProvider = HttpRuntime.WebObjectActivator
             Dim scriptManager As RadScriptManager
             If serviceProvider IsNot Nothing Then
-                scriptManager = CType(HttpRuntime.WebObjectActivator.GetService(GetType(RadScriptManager)), RadScriptManager)
+                scriptManager = CType(serviceProvider.GetService(GetType(RadScriptManager)), RadScriptManager)
             Else
                 scriptManager = New RadScriptManager()
             End If
@@ -96,7 +96,7 @@ Namespace ASP
             Dim serviceProvider As IServiceProvider = HttpRuntime.WebObjectActivator
             Dim skinManager As RadSkinManager
             If serviceProvider IsNot Nothing Then
-                skinManager = CType(HttpRuntime.WebObjectActivator.GetService(GetType(RadSkinManager)), RadSkinManager)
+                skinManager = CType(serviceProvider.GetService(GetType(RadSkinManager)), RadSkinManager)
             Else
                 skinManager = New RadSkinManager()
             End If
@@ -111,7 +111,7 @@ Namespace ASP
             Dim serviceProvider As IServiceProvider = HttpRuntime.WebObjectActivator
             Dim upload As RadAsyncUpload
             If serviceProvider IsNot Nothing Then
-                upload = CType(HttpRuntime.WebObjectActivator.GetService(GetType(RadAsyncUpload)), RadAsyncUpload)
+                upload = CType(serviceProvider.GetService(GetType(RadAsyncUpload)), RadAsyncUpload)
             Else
                 upload = New RadAsyncUpload()
             End If
@@ -169,7 +169,7 @@ Namespace ASP
             Dim serviceProvider As IServiceProvider = HttpRuntime.WebObjectActivator
             Dim confirmButton As Button
             If serviceProvider IsNot Nothing Then
-                confirmButton = CType(HttpRuntime.WebObjectActivator.GetService(GetType(Button)), Button)
+                confirmButton = CType(serviceProvider.GetService(GetType(Button)), Button)
             Else
                 confirmButton = New Button()
             End If
@@ -189,7 +189,7 @@ Namespace ASP
             Dim serviceProvider As IServiceProvider = HttpRuntime.WebObjectActivator
             Dim codeBlock As RadCodeBlock
             If serviceProvider IsNot Nothing Then
-                codeBlock = CType(HttpRuntime.WebObjectActivator.GetService(GetType(RadCodeBlock)), RadCodeBlock)
+                codeBlock = CType(serviceProvider.GetService(GetType(RadCodeBlock)), RadCodeBlock)
             Else
                 codeBlock = New RadCodeBlock()
             End If
@@ -212,7 +212,7 @@ Namespace ASP
             Dim serviceProvider As IServiceProvider = HttpRuntime.WebObjectActivator
             Dim form As HtmlForm
             If serviceProvider IsNot Nothing Then
-                form = CType(HttpRuntime.WebObjectActivator.GetService(GetType(HtmlForm)), HtmlForm)
+                form = CType(serviceProvider.GetService(GetType(HtmlForm)), HtmlForm)
             Else
                 form = New HtmlForm()
             End If
