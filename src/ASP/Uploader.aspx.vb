@@ -21,9 +21,7 @@ Namespace ASP
             Me.AppRelativeVirtualPath = "~/WebComponent/Upload/Uploader.aspx"
             If Not __initialized Then
                 __stringResource = Me.ReadStringResource()
-                Dim dependencies(0) As String
-                dependencies(0) = "~/WebComponent/Upload/Uploader.aspx"
-                __fileDependencies = Me.GetWrappedFileDependencies(dependencies)
+                __fileDependencies = Me.GetWrappedFileDependencies(New String() {"~/WebComponent/Upload/Uploader.aspx"})
                 __initialized = True
             End If
         End Sub
@@ -129,17 +127,14 @@ Namespace ASP
             ' Uploaded temporary files are kept for one hour. A confirm postback after that finds
             ' nothing to process.
             upload.TemporaryFileExpiration = TimeSpan.Parse("01:00:00")
-            Dim width As Unit = New Unit(390.0, UnitType.Pixel)
-            upload.Width = width
+            upload.Width = New Unit(390.0, UnitType.Pixel)
             upload.Localization.Cancel = "Cancelar"
             upload.Localization.Remove = "Remover"
             upload.Localization.[Select] = "Selecionar"
             upload.Localization.DropZone = "Arrastar ficheiros para aqui"
             ' Uploaded files are handed to the server only on a postback from these controls. The
             ' ID must match the confirm button's ID.
-            Dim triggers(0) As String
-            triggers(0) = "RadButton1"
-            upload.PostbackTriggers = triggers
+            upload.PostbackTriggers = New String() {"RadButton1"}
             ' This name must match the script function written by __RenderCodeBlock1.
             upload.OnClientFileUploaded = "fileSelected"
             ' Removing before adding leaves exactly one FileUploaded subscription, so the handler
