@@ -49,7 +49,7 @@ Namespace ASP
         End Property
 
         <DebuggerNonUserCode()>
-        Private Function __BuildControl__control3() As HtmlTitle
+        Private Function __BuildControlTitle() As HtmlTitle
             ' When an object activator is registered, it creates the control; otherwise the
             ' control is built directly. Every builder here follows this rule.
             Dim serviceProvider As IServiceProvider = HttpRuntime.WebObjectActivator
@@ -63,9 +63,9 @@ Namespace ASP
         End Function
 
         <DebuggerNonUserCode()>
-        Private Function __BuildControl__control2() As HtmlHead
+        Private Function __BuildControlHead() As HtmlHead
             Dim head As HtmlHead = New HtmlHead("head")
-            Dim title As HtmlTitle = __BuildControl__control3()
+            Dim title As HtmlTitle = __BuildControlTitle()
             Dim parser As IParserAccessor = head
             parser.AddParsedSubObject(title)
             ' This markup comes from the string resource at offset 0, 261 characters long. It
@@ -251,7 +251,7 @@ Namespace ASP
             Dim form As HtmlForm
             Dim parser As IParserAccessor = __ctrl
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "<!DOCTYPE html PUBLIC ""-//W3C//DTD XHTML 1.0 Transitional//EN"" ""http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd"">" & vbCrLf & "<html xmlns=""http://www.w3.org/1999/xhtml"">" & vbCrLf))
-            head = __BuildControl__control2()
+            head = __BuildControlHead()
             parser.AddParsedSubObject(head)
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "<body>" & vbCrLf & "    "))
             form = __BuildControlform1()
